@@ -124,7 +124,7 @@ Partial Public Class Form1
                 Podmioty = sesja_KNT.CreateObject("CDN.Kontrahenci")
                 ' The saved contractor is fetched again by its acronym, which is either the NIP or
                 ' the shortened name.
-                rKontrahent_KNT = Podmioty.Item("Knt_Kod='" & CType(rKontrahent_KNT, IKontrahent).Akronim & "'")
+                rKontrahent_KNT = Podmioty.Item("Knt_Kod='" & CType(rKontrahent_KNT, IKontrahent).Akronim.Replace("'", "''") & "'")
             Catch ex As Exception
                 ' Any failure while creating the contractor falls back to !NIEOKREŚLONY!.
                 Form_Status_Dodaj_Opis("#PBłąd dodawania kontrahenta: " & (pom_tab_TraNag_row(0) & "").ToString & " , NIP: " & Nip & "|Użyję kontrahenta: !NIEOKREŚLONY!")
@@ -208,10 +208,10 @@ Partial Public Class Form1
         ' nothing is read.
         If OpenFileDialog1.FileName <> "*.xls" And OpenFileDialog1.FileName <> "*.xlsx" Then
             JK_Progres_Pokaz_Center_Form(Me, JK_Progres)
+            Dim Myconnection As OleDbConnection = Nothing
             Try
                 Dim Conn As String = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & OpenFileDialog1.FileName & ";Extended Properties='Excel 12.0;HDR=YES';"
                 Dim komenda As String
-                Dim Myconnection As OleDbConnection
                 Dim Command As OleDbCommand
                 Dim DataAdapter As OleDbDataAdapter
                 ' The sheet is chosen by the combo text plus "$", so the workbook needs a sheet
@@ -236,6 +236,7 @@ Partial Public Class Form1
                 Myconnection.Dispose()
                 Button_Zapisz.Enabled = True
             Catch ex As Exception
+                If Myconnection IsNot Nothing Then Myconnection.Dispose()
                 JK_Progres_Ukryj(JK_Progres)
                 JK_Komunikat(_Tlo.Tlo_Czerwone, _Ikona.Error_48x48, "Błąd", ex.Message, "", _Button_Ikona.button_OK, "", CType(0, _Button_Ikona), True, -1, DialogResult.OK)
             End Try

@@ -48,7 +48,8 @@ Namespace CDNBase
     End Class
 
     ' A collection such as "CDN.Kontrahenci": AddNew adds to the session, Item("Pole='wartość'") finds
-    ' a stored object by Knt_Kod (Akronim) or FPl_Nazwa (Nazwa).
+    ' a stored object by Knt_Kod (Akronim) or FPl_Nazwa (Nazwa); the value is an SQL string, '' in it
+    ' stands for one quote.
     Public Class Kolekcja
         Private ReadOnly Sesja As AdoSession, Nazwa As String
 
@@ -62,7 +63,9 @@ Namespace CDNBase
         End Function
 
         Public Function Item(filtr As String) As Object
-            Dim wartosc = filtr.Substring(filtr.IndexOf("='") + 2).TrimEnd("'"c)
+            Dim dopasowanie = Text.RegularExpressions.Regex.Match(filtr, "^\w+='((?:[^']|'')*)'$")
+            If Not dopasowanie.Success Then Throw New ArgumentException("Błędny filtr: " & filtr)
+            Dim wartosc = dopasowanie.Groups(1).Value.Replace("''", "'")
             SyncLock AdoSession.Magazyn
                 For Each o In AdoSession.Magazyn(Nazwa)
                     If If(filtr.StartsWith("Knt_Kod="), o.Akronim, o.Nazwa) = wartosc Then Return o
