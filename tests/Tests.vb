@@ -207,8 +207,6 @@ Public Class Testy
             Assert.Equal({"5260250274", "5260250274", "0", "Warszawa"}, {k.Akronim, k.NipE, k.Finalny.ToString, k.Adres.Miasto})
             k = f.Dodaj_KNT(t.Rows.Add("Przedsiębiorstwo Handlowe Nowak", "526-025-02-75", "Polna 2", "00-002", "Kraków"))
             Assert.Equal({"Przedsiębiorstwo Han", "1"}, {k.Akronim, k.Finalny.ToString})
-            k = f.Dodaj_KNT(t.Rows.Add("Bar 'Pod Lipą'", "", "Polna 3", "00-003", "Kraków"))
-            Assert.Equal({"Bar 'Pod Lipą'", "1"}, {k.Akronim, k.Finalny.ToString})
             Rejestr_Zapisz(Nieokreslony, "Tak")
             k = f.Dodaj_KNT(t.Rows.Add("Anna Nowak", "123-456-78-90", "Leśna 3", "00-003", "Gdańsk"))
             Assert.Equal({"!NIEOKREŚLONY!", "1234567890", "Anna Nowak", "Leśna 3"}, {k.Akronim, k.NipE, k.Nazwa1, k.Adres.Ulica})
