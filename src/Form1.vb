@@ -35,7 +35,7 @@ Partial Public Class Form1
                                    "", {"Tak", "Nie"})
         MyApp_Par_Dodatkowe.AddNew("Wymagane moduły Optimy <KB;KB+;HA;HA+;KP;KH;KH+>", "KB;KP")
 
-        JK_Dodaj_Handler_MouseEnter_Leave(CType(Me, Control))
+        JK_Dodaj_Handler_MouseEnter_Leave(Me)
 
         _Wspolpraca_Z_Optima = True
         _Sprawdzac_Wersje = False
@@ -82,7 +82,7 @@ Partial Public Class Form1
             rKontrahent_KNT = Uzyj_KNT_Nieokreslony(rKontrahent_KNT, pom_tab_TraNag_row)
 
         Else
-            Dim Nip As String = (pom_tab_TraNag_row("Nip") & "").ToString
+            Dim Nip As String = pom_tab_TraNag_row("Nip") & ""
             ' Spaces and dashes are removed, so "123-456 78 90" becomes "1234567890".
             Nip = Nip.Replace(" ", "").Replace("-", "").Trim
             sesja_KNT = JK_OPT_Login.CreateSession
@@ -91,43 +91,43 @@ Partial Public Class Form1
                 sesja_KNT = JK_OPT_Login.CreateSession
                 Podmioty = sesja_KNT.CreateObject("CDN.Kontrahenci")
                 rKontrahent_KNT = Podmioty.addNew
-                Dim res As INumerNIP = CType(CType(rKontrahent_KNT, IKontrahent).NumerNIP, INumerNIP)
+                Dim res As INumerNIP = rKontrahent_KNT.NumerNIP
 
                 ' A result of 0 marks the NIP as invalid. The acronym then falls back to the first
                 ' 20 characters of column 0, and the contractor is marked as final (Finalny = 1).
                 If res.SprawdzNIP("", Nip) = 0 Then
-                    Form_Status_Dodaj_Opis("#PBłędny NIP: " & Nip & " !|Akronimem kontrahenta będzie: " & Mid((pom_tab_TraNag_row(0) & "").ToString, 1, 20))
+                    Form_Status_Dodaj_Opis("#PBłędny NIP: " & Nip & " !|Akronimem kontrahenta będzie: " & Mid(pom_tab_TraNag_row(0) & "", 1, 20))
                     Nip = ""
 
                 End If
 
                 If Nip <> "" Then
-                    CType(rKontrahent_KNT, IKontrahent).Akronim = Nip
-                    CType(rKontrahent_KNT, IKontrahent).NipE = Nip
-                    CType(rKontrahent_KNT, IKontrahent).Finalny = 0
+                    rKontrahent_KNT.Akronim = Nip
+                    rKontrahent_KNT.NipE = Nip
+                    rKontrahent_KNT.Finalny = 0
                 Else
-                    CType(rKontrahent_KNT, IKontrahent).Akronim = Mid((pom_tab_TraNag_row(0) & "").ToString, 1, 20)
-                    CType(rKontrahent_KNT, IKontrahent).Finalny = 1
+                    rKontrahent_KNT.Akronim = Mid(pom_tab_TraNag_row(0) & "", 1, 20)
+                    rKontrahent_KNT.Finalny = 1
                 End If
 
                 ' The name is spread over three 50-character fields, so characters past 150 are
                 ' dropped. Mid returns "" when the start is past the end.
-                CType(rKontrahent_KNT, IKontrahent).Nazwa1 = Mid((pom_tab_TraNag_row(0) & "").ToString, 1, 50)
-                CType(rKontrahent_KNT, IKontrahent).Nazwa2 = Mid((pom_tab_TraNag_row(0) & "").ToString, 51, 50)
-                CType(rKontrahent_KNT, IKontrahent).Nazwa3 = Mid((pom_tab_TraNag_row(0) & "").ToString, 101, 50)
-                CType(rKontrahent_KNT, IKontrahent).Adres.Ulica = (pom_tab_TraNag_row("Adres") & "").ToString & ""
-                CType(rKontrahent_KNT, IKontrahent).Adres.KodPocztowyZKreska = (pom_tab_TraNag_row("Kod pocztowy") & "").ToString
-                CType(rKontrahent_KNT, IKontrahent).Adres.Miasto = (pom_tab_TraNag_row("Miejscowość") & "").ToString
-                CType(rKontrahent_KNT, IKontrahent).Adres.Poczta = (pom_tab_TraNag_row("Miejscowość") & "").ToString
+                rKontrahent_KNT.Nazwa1 = Mid(pom_tab_TraNag_row(0) & "", 1, 50)
+                rKontrahent_KNT.Nazwa2 = Mid(pom_tab_TraNag_row(0) & "", 51, 50)
+                rKontrahent_KNT.Nazwa3 = Mid(pom_tab_TraNag_row(0) & "", 101, 50)
+                rKontrahent_KNT.Adres.Ulica = pom_tab_TraNag_row("Adres") & ""
+                rKontrahent_KNT.Adres.KodPocztowyZKreska = pom_tab_TraNag_row("Kod pocztowy") & ""
+                rKontrahent_KNT.Adres.Miasto = pom_tab_TraNag_row("Miejscowość") & ""
+                rKontrahent_KNT.Adres.Poczta = pom_tab_TraNag_row("Miejscowość") & ""
                 sesja_KNT.Save()
-                Form_Status_Dodaj_Opis("#PDodano kontrahenta: " & (pom_tab_TraNag_row(0) & "").ToString & " , NIP: " & Nip)
+                Form_Status_Dodaj_Opis("#PDodano kontrahenta: " & pom_tab_TraNag_row(0) & " , NIP: " & Nip)
                 Podmioty = sesja_KNT.CreateObject("CDN.Kontrahenci")
                 ' The saved contractor is fetched again by its acronym, which is either the NIP or
                 ' the shortened name.
-                rKontrahent_KNT = Podmioty.Item("Knt_Kod='" & CType(rKontrahent_KNT, IKontrahent).Akronim.Replace("'", "''") & "'")
+                rKontrahent_KNT = Podmioty.Item("Knt_Kod='" & rKontrahent_KNT.Akronim.Replace("'", "''") & "'")
             Catch ex As Exception
                 ' Any failure while creating the contractor falls back to !NIEOKREŚLONY!.
-                Form_Status_Dodaj_Opis("#PBłąd dodawania kontrahenta: " & (pom_tab_TraNag_row(0) & "").ToString & " , NIP: " & Nip & "|Użyję kontrahenta: !NIEOKREŚLONY!")
+                Form_Status_Dodaj_Opis("#PBłąd dodawania kontrahenta: " & pom_tab_TraNag_row(0) & " , NIP: " & Nip & "|Użyję kontrahenta: !NIEOKREŚLONY!")
                 rKontrahent_KNT = Uzyj_KNT_Nieokreslony(rKontrahent_KNT, pom_tab_TraNag_row)
             End Try
         End If
@@ -142,14 +142,14 @@ Partial Public Class Form1
         sesja_KNT = JK_OPT_Login.CreateSession
         Dim Kontrahent_KNT_Kontrahenci As Object = sesja_KNT.CreateObject("CDN.Kontrahenci")
         rKontrahent_KNT = Kontrahent_KNT_Kontrahenci.Item("Knt_Kod='!NIEOKREŚLONY!'")
-        CType(rKontrahent_KNT, IKontrahent).NipE = pom_tab_TraNag_row("Nip").ToString.Replace(" ", "").Replace("-", "").Trim
-        CType(rKontrahent_KNT, IKontrahent).Nazwa1 = Mid((pom_tab_TraNag_row(0) & "").ToString, 1, 50)
-        CType(rKontrahent_KNT, IKontrahent).Nazwa2 = Mid((pom_tab_TraNag_row(0) & "").ToString, 51, 50)
-        CType(rKontrahent_KNT, IKontrahent).Nazwa3 = Mid((pom_tab_TraNag_row(0) & "").ToString, 101, 50)
-        CType(rKontrahent_KNT, IKontrahent).Adres.Ulica = (pom_tab_TraNag_row("Adres") & "").ToString & ""
-        CType(rKontrahent_KNT, IKontrahent).Adres.KodPocztowyZKreska = (pom_tab_TraNag_row("Kod pocztowy") & "").ToString
-        CType(rKontrahent_KNT, IKontrahent).Adres.Miasto = (pom_tab_TraNag_row("Miejscowość") & "").ToString
-        CType(rKontrahent_KNT, IKontrahent).Adres.Poczta = (pom_tab_TraNag_row("Miejscowość") & "").ToString
+        rKontrahent_KNT.NipE = pom_tab_TraNag_row("Nip").ToString.Replace(" ", "").Replace("-", "").Trim
+        rKontrahent_KNT.Nazwa1 = Mid(pom_tab_TraNag_row(0) & "", 1, 50)
+        rKontrahent_KNT.Nazwa2 = Mid(pom_tab_TraNag_row(0) & "", 51, 50)
+        rKontrahent_KNT.Nazwa3 = Mid(pom_tab_TraNag_row(0) & "", 101, 50)
+        rKontrahent_KNT.Adres.Ulica = pom_tab_TraNag_row("Adres") & ""
+        rKontrahent_KNT.Adres.KodPocztowyZKreska = pom_tab_TraNag_row("Kod pocztowy") & ""
+        rKontrahent_KNT.Adres.Miasto = pom_tab_TraNag_row("Miejscowość") & ""
+        rKontrahent_KNT.Adres.Poczta = pom_tab_TraNag_row("Miejscowość") & ""
         Return rKontrahent_KNT
     End Function
 
@@ -238,7 +238,7 @@ Partial Public Class Form1
             Catch ex As Exception
                 If Myconnection IsNot Nothing Then Myconnection.Dispose()
                 JK_Progres_Ukryj(JK_Progres)
-                JK_Komunikat(_Tlo.Tlo_Czerwone, _Ikona.Error_48x48, "Błąd", ex.Message, "", _Button_Ikona.button_OK, "", CType(0, _Button_Ikona), True, -1, DialogResult.OK)
+                JK_Komunikat(_Tlo.Tlo_Czerwone, _Ikona.Error_48x48, "Błąd", ex.Message, "", _Button_Ikona.button_OK, "", 0, True, -1, DialogResult.OK)
             End Try
             JK_Progres_Ukryj(JK_Progres)
         End If
@@ -269,11 +269,11 @@ Partial Public Class Form1
                         Dim rejestr_nowy_dokuemt As CDNRVAT.VATClass = JK_OPT_Sesja.CreateObject("CDN.RejestryVat").AddNew
                         ' Every entry is posted against the !NIEOKREŚLONY! contractor. The row's
                         ' own name goes into Nazwa1 and Nazwa2 instead.
-                        Kontrahent_KNT = CType(JK_OPT_Sesja.CreateObject("CDN.Kontrahenci").Item("Knt_Kod='!NIEOKREŚLONY!'"), CDNHeal.Kontrahent)
+                        Kontrahent_KNT = JK_OPT_Sesja.CreateObject("CDN.Kontrahenci").Item("Knt_Kod='!NIEOKREŚLONY!'")
 
                         rejestr_nowy_dokuemt.Podmiot = Kontrahent_KNT
-                        rejestr_nowy_dokuemt.Nazwa1 = (Row(1) & "").ToString
-                        rejestr_nowy_dokuemt.Nazwa2 = (Row(2) & "").ToString
+                        rejestr_nowy_dokuemt.Nazwa1 = Row(1) & ""
+                        rejestr_nowy_dokuemt.Nazwa2 = Row(2) & ""
                         rejestr_nowy_dokuemt.Dokument = Row(3) & ""
                         ' Typ is 2 for sales and 1 for purchases. The register name is the sheet
                         ' name.
@@ -295,7 +295,7 @@ Partial Public Class Form1
                         End If
 
                         ' A payment form named "przelew" must exist in the company database.
-                        rejestr_nowy_dokuemt.FormaPlatnosci = CType(JK_OPT_Sesja.CreateObject("CDN.FormyPlatnosci").Item("FPl_Nazwa='przelew'"), OP_KASBOLib.FormaPlatnosci)
+                        rejestr_nowy_dokuemt.FormaPlatnosci = JK_OPT_Sesja.CreateObject("CDN.FormyPlatnosci").Item("FPl_Nazwa='przelew'")
 
                         Dim rVATElement As VATElement = rejestr_nowy_dokuemt.Elementy.AddNew
                         ' The rate is always 23. The VAT amount comes from the sheet and is not

@@ -203,7 +203,7 @@ Public Class Testy
         Assert.True(JK_CDN_LogowanieAutomatyczne("KB;KP", f))
         Try
             Rejestr_Zapisz(Nieokreslony, "Nie")
-            Dim k = CType(f.Dodaj_KNT(t.Rows.Add("Przedsiębiorstwo Handlowe Kowalski", "526-025-02-74", "Polna 1", "00-001", "Warszawa")), CDNHeal.IKontrahent)
+            Dim k = f.Dodaj_KNT(t.Rows.Add("Przedsiębiorstwo Handlowe Kowalski", "526-025-02-74", "Polna 1", "00-001", "Warszawa"))
             Assert.Equal({"5260250274", "5260250274", "0", "Warszawa"}, {k.Akronim, k.NipE, k.Finalny.ToString, k.Adres.Miasto})
             k = f.Dodaj_KNT(t.Rows.Add("Przedsiębiorstwo Handlowe Nowak", "526-025-02-75", "Polna 2", "00-002", "Kraków"))
             Assert.Equal({"Przedsiębiorstwo Han", "1"}, {k.Akronim, k.Finalny.ToString})

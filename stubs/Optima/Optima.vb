@@ -77,15 +77,11 @@ Namespace CDNBase
 End Namespace
 
 Namespace CDNHeal
-    Public Class IKontrahent
+    Public Class Kontrahent
         Public Akronim, NipE, Nazwa1, Nazwa2, Nazwa3 As String
         Public Finalny As Integer
         Public ReadOnly Adres As New Adres
         Public ReadOnly NumerNIP As New INumerNIP
-    End Class
-
-    Public Class Kontrahent
-        Inherits IKontrahent
     End Class
 
     Public Class KontrahentClass
