@@ -50,8 +50,8 @@ Partial Public Class Form1
     Public _load As Boolean
 
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        SS_Dolny.Visible = 1
-        SS_Gorny.Visible = 1
+        SS_Dolny.Visible = True
+        SS_Gorny.Visible = True
         _Czy_Wersja_Demo = _Czy_Wersja_Demo
         _Licencja_WersjaNr = _Licencja_WersjaNr
         TSL_Status.TextAlign = ContentAlignment.MiddleLeft
